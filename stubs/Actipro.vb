@@ -49,17 +49,11 @@ Namespace ActiproSoftware.Windows.Themes.Generation
     End Enum
 
     Public Class ThemeDefinition
-        Private ReadOnly _name As String
-
         Public Sub New(name As String)
-            _name = name
+            Me.Name = name
         End Sub
 
         Public ReadOnly Property Name As String
-            Get
-                Return _name
-            End Get
-        End Property
     End Class
 
     Public Class OfficeColorfulThemeDefinition

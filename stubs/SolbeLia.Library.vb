@@ -53,17 +53,11 @@ Namespace SolbeLia.Library.Application
     Public Class ModeDescriptor
         Implements IApplicationModeDescriptor
 
-        Private ReadOnly _name As String
-
         Public Sub New(name As String)
-            _name = name
+            Me.Name = name
         End Sub
 
         Public ReadOnly Property Name As String Implements IApplicationModeDescriptor.Name
-            Get
-                Return _name
-            End Get
-        End Property
     End Class
 
     Public Class ModeFactory
