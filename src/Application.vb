@@ -135,9 +135,9 @@ Public Class Application
         ' Closing subscribers are notified before the application and its services are torn down.
         ' The usage proxy stops last.
         OnClosing(EventArgs.Empty)
-        _automateWorks.TerminateApplication()
+        _automateWorks?.TerminateApplication()
 
-        _automateWorks.TerminateServices()
+        _automateWorks?.TerminateServices()
         TerminateServices()
 
         AutomateWorksApplication.TerminateUsageProxy()
@@ -153,15 +153,13 @@ Public Class Application
     End Sub
 
     Private Sub TerminateServices() Implements IApplicationHost.TerminateServices
-        _userInterfaceFactory.Dispose()
+        _userInterfaceFactory?.Dispose()
         _userInterfaceFactory = Nothing
-
-        _automateWorks.TerminateServices()
 
         _viewFactory = Nothing
         _modeFactory = Nothing
 
-        _services.Dispose()
+        _services?.Dispose()
         _services = Nothing
     End Sub
 
