@@ -19,16 +19,16 @@ Public Class ApplicationTheme
         ActiproSoftware.Windows.Themes.ThemeManager.BeginUpdate()
         Try
             ' Create the custom theme definition
-            Dim themeDefinition As ActiproSoftware.Windows.Themes.Generation.ThemeDefinition
+            Dim themeDefinition As ActiproSoftware.Windows.Themes.Generation.OfficeColorfulThemeDefinition
 
             ' Set common properties for all variations of the theme
             Dim name As String = "Custom"
 
             ' Create the variations
             themeDefinition = New ActiproSoftware.Windows.Themes.Generation.OfficeColorfulThemeDefinition(name)
-            CType(themeDefinition, ActiproSoftware.Windows.Themes.Generation.OfficeColorfulThemeDefinition).BaseColorOrange = System.Windows.Media.Color.FromArgb(&HFF, &HEC, &H71, &H77)
-            CType(themeDefinition, ActiproSoftware.Windows.Themes.Generation.OfficeColorfulThemeDefinition).PrimaryAccentColorFamilyName = ActiproSoftware.Windows.Themes.Generation.ColorFamilyName.Orange
-            CType(themeDefinition, ActiproSoftware.Windows.Themes.Generation.OfficeColorfulThemeDefinition).WindowColorFamilyName = ActiproSoftware.Windows.Themes.Generation.ColorFamilyName.Gray
+            themeDefinition.BaseColorOrange = System.Windows.Media.Color.FromArgb(&HFF, &HEC, &H71, &H77)
+            themeDefinition.PrimaryAccentColorFamilyName = ActiproSoftware.Windows.Themes.Generation.ColorFamilyName.Orange
+            themeDefinition.WindowColorFamilyName = ActiproSoftware.Windows.Themes.Generation.ColorFamilyName.Gray
             ActiproSoftware.Windows.Themes.ThemeManager.RegisterThemeDefinition(themeDefinition)
 
             ActiproSoftware.Windows.Themes.ThemeManager.AreNativeThemesEnabled = True
