@@ -47,7 +47,7 @@ Public Class Application
     Implements IApplicationHost
 
     Private _automateWorks As Global.SolbeLia.AutomateWorks.Application
-    Private WithEvents _mainUserinterface As IUserInterface
+    Private WithEvents _mainUserInterface As IUserInterface
     Private _userInterfaceFactory As UserInterfaceFactory
     Private _viewFactory As ViewFactory
     Private _modeFactory As ModeFactory
@@ -63,7 +63,7 @@ Public Class Application
     Public ReadOnly Property MainUserInterface As IUserInterface
 
         Get
-            Return _mainUserinterface
+            Return _mainUserInterface
         End Get
     End Property
 
@@ -117,8 +117,8 @@ Public Class Application
 
             ' Assigning the WithEvents field hooks Terminated, so closing the main interface shuts
             ' the host down from this point on.
-            _mainUserinterface = _automateWorks.MainUserInterface
-            _mainUserinterface.TopMost = True
+            _mainUserInterface = _automateWorks.MainUserInterface
+            _mainUserInterface.TopMost = True
         Catch ex As Exception
             Dim msg As New Text.StringBuilder
             msg.AppendLine("Unhandled exception occured while trying to start AutomateWorks:")
@@ -173,7 +173,7 @@ Public Class Application
         Me.Shutdown()
     End Sub
 
-    Private Sub _mainWindow_Terminated(sender As Object, e As EventArgs) Handles _mainUserinterface.Terminated
+    Private Sub _mainUserInterface_Terminated(sender As Object, e As EventArgs) Handles _mainUserInterface.Terminated
         Me.Shutdown()
     End Sub
 
