@@ -34,17 +34,14 @@ Namespace SolbeLia.Library.UserInterface
     Public Class UserInterfaceFactory
         Implements IDisposable
 
-        Private _userInterface As IUserInterface
-
         Public Function CreateUserInterface() As IUserInterface
             Dim window As New UserInterfaceWindow()
             window.Show()
-            _userInterface = window
             Return window
         End Function
 
+        ' The factory holds nothing, so there is nothing to release.
         Public Sub Dispose() Implements IDisposable.Dispose
-            _userInterface = Nothing
         End Sub
     End Class
 End Namespace
